@@ -204,7 +204,7 @@ Partial Public Class BarcordPrinter
 
     End Sub
 
-    Private Function TryLoadEnv(ByRef dtSet As System.Data.DataSet) As Boolean
+    Friend Function TryLoadEnv(ByRef dtSet As System.Data.DataSet) As Boolean
         Try
             ' A relative path resolves against the process's current directory, not the
             ' executable's folder.
@@ -234,7 +234,7 @@ Partial Public Class BarcordPrinter
         End Try
     End Function
 
-    Private Function TrySaveEnv(dtSet As System.Data.DataSet) As Boolean
+    Friend Function TrySaveEnv(dtSet As System.Data.DataSet) As Boolean
         Try
             Const path As String = "./Env/system.xml"
             ' False means overwrite: the whole file is replaced by the DataSet.

@@ -94,9 +94,6 @@ Partial Public Class BarcordPrinter
     Private Const IME_CMODE_FULLSHAPE As Integer = 8
     Private Const IME_SMODE_NONE As Integer = 0
 
-    ' Y.mdb の配布元
-    Private Const YMasterDownloadUrl As String = "https://downloads.example/y.mdb"
-
     Private components As System.ComponentModel.IContainer
 
     Friend WithEvents ListBox7 As System.Windows.Forms.ListBox
