@@ -410,8 +410,8 @@ Partial Public Class BarcordPrinter
         Form3.TextBox2.Text = GetKikakuDisplayCode(k)
         Form3.TextBox3.Text = yakka.Text
         Form3.TextBox4.Text = Oroshi.Text
-        Form3.TextBox5.Text = k.Seizou
-        Form3.TextBox6.Text = k.HousouText
+        Form3.TextBox5.Text = k.HousouText
+        Form3.TextBox6.Text = k.Seizou
         Form3.TextBox7.Text = TextBox1.Text
         Form3.TextBox8.Text = Comment.Text
         Form3.ShowDialog()

@@ -116,6 +116,7 @@ Partial Class BarcordPrinter
         'lstRecord
         '
         Me.lstRecord.ContextMenuStrip = Me.ContextMenuStrip1
+        Me.lstRecord.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
         Me.lstRecord.ForeColor = System.Drawing.SystemColors.WindowText
         Me.lstRecord.FormattingEnabled = True
         Me.lstRecord.HorizontalScrollbar = True

@@ -63,9 +63,9 @@ Public Module Module1
             ' StreamWriter does not create missing folders, so the folder must exist first.
             If IO.Directory.Exists(baseDir & DEF_FLD) = False Then IO.Directory.CreateDirectory(baseDir & DEF_FLD) 'フォルダーがない場合は作る
 
-            ' False overwrites the whole file. Encoding.Default must match the one in ReadEnv, or
-            ' the Japanese wholesaler names are read back wrongly.
-            sw = New IO.StreamWriter(xmlFile, False, Encoding.Default)
+            ' False overwrites the whole file. Shift_JIS must match ReadEnv and every other reader
+            ' of the file, or the Japanese wholesaler names are read back wrongly.
+            sw = New IO.StreamWriter(xmlFile, False, Encoding.GetEncoding("Shift_Jis"))
 
             Dim serializer As New XmlSerializer(GetType(EnvData))
 
@@ -89,7 +89,7 @@ Public Module Module1
             Dim xmlFile As String = baseDir & DEF_FLD & "\" & DEF_FIL
 
             If File.Exists(xmlFile) Then
-                sr = New StreamReader(xmlFile, Encoding.Default)
+                sr = New StreamReader(xmlFile, Encoding.GetEncoding("Shift_Jis"))
 
                 Dim serializer As New XmlSerializer(GetType(EnvData))
 
