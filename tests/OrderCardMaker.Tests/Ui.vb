@@ -1,0 +1,96 @@
+Imports OrderCardMaker
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives the program's own forms from a test: the forms come from My.Forms as the program makes
+''' them, and a modal dialog or message box is answered by a timer while it is shown.
+''' </summary>
+Friend Module Ui
+
+    ''' <summary>
+    ''' The output folder is the working folder, as the start command makes it. The test runner's
+    ''' domain names its base folder without the trailing separator that a program's has, and
+    ''' Module1 appends "Env" to it, so the separator is put back.
+    ''' </summary>
+    Friend Sub Prepare(Optional freshEnv As Boolean = True)
+        Dim setup = CType(GetType(AppDomain).GetProperty("SetupInformationNoCopy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(AppDomain.CurrentDomain), AppDomainSetup)
+        setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        If freshEnv AndAlso Directory.Exists("Env") Then Directory.Delete("Env", True)
+    End Sub
+
+    Friend Function MainForm() As BarcordPrinter
+        Dim f As BarcordPrinter = Global.OrderCardMaker.My.MyProject.Forms.BarcordPrinter
+        If Not f.Visible Then f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>Closes the main form so that the next MainForm() starts the program anew.</summary>
+    Friend Sub CloseMain()
+        Dim f As BarcordPrinter = Global.OrderCardMaker.My.MyProject.Forms.BarcordPrinter
+        f.Close()
+        Global.OrderCardMaker.My.MyProject.Forms.BarcordPrinter = Nothing
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Runs trigger; while it runs, each form that opens (a dialog or a message box) is handed to
+    ''' the next of the answers, in order. Returns the titles and texts of the forms answered.
+    ''' </summary>
+    Friend Function WithAnswers(trigger As Action, ParamArray answers As Action(Of Form)()) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim nextAnswer As Integer = 0
+        Dim timer As New Timer() With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                    If f.Visible AndAlso Not known.Contains(f) Then
+                        known.Add(f)
+                        seen.Add(f.Text & ": " & String.Join(" ", AllText(f)))
+                        If nextAnswer < answers.Length Then
+                            answers(nextAnswer)(f)
+                            nextAnswer += 1
+                        Else
+                            f.Close()
+                        End If
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            trigger()
+            Dim until As DateTime = DateTime.Now.AddSeconds(2)
+            While nextAnswer < answers.Length AndAlso DateTime.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+        Return seen
+    End Function
+
+    ''' <summary>Closes a form, as its close button does.</summary>
+    Friend ReadOnly Dismiss As Action(Of Form) = Sub(f) f.Close()
+
+    Friend Function AllText(c As Control) As IEnumerable(Of String)
+        Dim texts As New List(Of String)
+        For Each child As Control In c.Controls
+            If child.Text <> "" Then texts.Add(child.Text)
+            texts.AddRange(AllText(child))
+        Next
+        ' Mono's message box paints its text itself and keeps it in a field.
+        Dim field = c.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If field IsNot Nothing Then texts.Add(CStr(field.GetValue(c)))
+        Return texts
+    End Function
+
+    Friend Function Invoke(target As Object, name As String, ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static).Invoke(target, args)
+    End Function
+
+End Module
