@@ -93,4 +93,26 @@ Friend Module Ui
         Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static).Invoke(target, args)
     End Function
 
+    ''' <summary>Answers a file dialog with a path, or an input box with a text, and presses its button.</summary>
+    Friend Function Fill(text As String, button As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim boxes = Descendants(f).Where(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle <> ComboBoxStyle.DropDownList AndAlso c.Text.Contains("."))).ToList()
+                   boxes.Last().Text = text
+                   Click(f, button)
+               End Sub
+    End Function
+
+    Friend Sub Click(f As Form, buttonText As String)
+        CType(Descendants(f).First(Function(c) TypeOf c Is Button AndAlso c.Text = buttonText), Button).PerformClick()
+    End Sub
+
+    Friend Function Descendants(c As Control) As IEnumerable(Of Control)
+        Dim all As New List(Of Control)
+        For Each child As Control In c.Controls
+            all.Add(child)
+            all.AddRange(Descendants(child))
+        Next
+        Return all
+    End Function
+
 End Module
