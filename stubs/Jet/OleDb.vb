@@ -23,6 +23,7 @@ Namespace Global.System.Data.OleDb
             SqliteFunction.RegisterFunction(GetType(JetIsNumeric))
             SqliteFunction.RegisterFunction(GetType(JetCLng))
             SqliteFunction.RegisterFunction(GetType(JetCDbl))
+            SqliteFunction.RegisterFunction(GetType(JetLike))
         End Sub
 
         Public Sub New()
@@ -328,6 +329,20 @@ Namespace Global.System.Data.OleDb
         Inherits SqliteFunction
         Public Overrides Function Invoke(args As Object()) As Object
             Return Microsoft.VisualBasic.CompilerServices.Conversions.ToDouble(args(0))
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Jet's LIKE with % and _, compared as text: case, width and kana type are ignored, as Visual
+    ''' Basic's Like does under Option Compare Text.
+    ''' </summary>
+    <SqliteFunction(Name:="like", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Friend Class JetLike
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(args As Object()) As Object
+            If Convert.IsDBNull(args(0)) OrElse Convert.IsDBNull(args(1)) Then Return DBNull.Value
+            Dim pattern As String = Regex.Replace(CStr(args(0)), "[\[\]#*?%_]", Function(m) If(m.Value = "%", "*", If(m.Value = "_", "?", "[" & m.Value & "]")))
+            Return If(Microsoft.VisualBasic.CompilerServices.LikeOperator.LikeString(CStr(args(1)), pattern, Microsoft.VisualBasic.CompareMethod.Text), 1, 0)
         End Function
     End Class
 

@@ -115,4 +115,36 @@ Friend Module Ui
         Return all
     End Function
 
+    Private _masterMade As Boolean
+
+    ''' <summary>
+    ''' Builds y.mdb from the sample MEDIS master through Form5 (MDB作成), as the user does, once a
+    ''' run unless asked again; returns the title and text of each window it answered.
+    ''' </summary>
+    Friend Function MakeSampleMaster(Optional again As Boolean = False, Optional era As String = "R07") As List(Of String)
+        If _masterMade AndAlso Not again Then Return Nothing
+        Dim f5 = Global.OrderCardMaker.My.MyProject.Forms.Form5
+        f5.Show()
+        Dim seen = WithAnswers(Sub() f5.Button1.PerformClick(), Fill(Path.GetFullPath("MEDIS_sample.csv"), "Open"), Fill(era, "OK"), Dismiss, Dismiss)
+        f5.Close()
+        _masterMade = True
+        Return seen
+    End Function
+
+    ''' <summary>Searches from the main form as the 検索 button does.</summary>
+    Friend Function Search(f As BarcordPrinter, text As String) As String()
+        f.SerchText.Text = text
+        f.Serch.PerformClick()
+        Application.DoEvents()
+        Return f.lstRecord.Items.Cast(Of String)().ToArray()
+    End Function
+
+    ''' <summary>One value from y.mdb, read with SQLite itself (y.mdb is a SQLite file here).</summary>
+    Friend Function Scalar(sql As String) As Object
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=y.mdb")
+            cn.Open()
+            Return New Mono.Data.Sqlite.SqliteCommand(sql, cn).ExecuteScalar()
+        End Using
+    End Function
+
 End Module
