@@ -43,8 +43,9 @@ Public Class JetTests
             Assert.Equal({"（後)ロキソプロフェンＮａ錠６０ｍｇ「サワイ」"}, Search(f, "ロキソ サワイ"))
             Assert.Contains("ツムラ葛根湯エキス顆粒（医療用）", Search(f, "1"))
             Assert.Equal({"ツムラ葛根湯エキス顆粒（医療用）"}, Search(f, "かっこん"))
+            Assert.Equal({"（後)ｱｾﾄｱﾐﾉﾌｪﾝ錠200mg｢ﾃﾞｼﾞﾀﾙ｣"}, Search(f, "ｱｾﾄ"))
             f.CheckBox2.Checked = True
-            Assert.Equal(2, Search(f, "アセトアミノフェン").Length)
+            Assert.Equal({"カロナール錠２００"}, Search(f, "アセトアミノフェン"))
             f.CheckBox2.Checked = False
         Finally
             CloseMain()
