@@ -51,7 +51,10 @@ Friend Module Ui
                         known.Add(f)
                         seen.Add(f.Text & ": " & String.Join(" ", AllText(f)))
                         If nextAnswer < answers.Length Then
-                            answers(nextAnswer)(f)
+                            ' Answered from the message loop, not from this tick, so that a window
+                            ' the answer opens is answered in its turn.
+                            Dim answer = answers(nextAnswer), form = f
+                            f.BeginInvoke(Sub() answer(form))
                             nextAnswer += 1
                         Else
                             f.Close()
@@ -62,8 +65,8 @@ Friend Module Ui
         timer.Start()
         Try
             trigger()
-            Dim until As DateTime = DateTime.Now.AddSeconds(2)
-            While nextAnswer < answers.Length AndAlso DateTime.Now < until
+            Dim until As DateTime = DateTime.Now.AddSeconds(3)
+            While (nextAnswer < answers.Length OrElse Application.OpenForms.Cast(Of Form)().Any(Function(x) x.Visible AndAlso Not known.Contains(x))) AndAlso DateTime.Now < until
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             End While
@@ -145,6 +148,16 @@ Friend Module Ui
             cn.Open()
             Return New Mono.Data.Sqlite.SqliteCommand(sql, cn).ExecuteScalar()
         End Using
+    End Function
+
+    ''' <summary>The text that a ToolTip shows now (Mono keeps it in its tip window).</summary>
+    Friend Function TipText(tip As ToolTip) As String
+        Dim field = GetType(ToolTip).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).First(Function(x) x.FieldType.Name = "ToolTipWindow")
+        Return CType(field.GetValue(tip), Control).Text
+    End Function
+
+    Friend Function Field(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(target)
     End Function
 
 End Module
