@@ -119,6 +119,10 @@ Public Class Form1
   End Sub
 
   Private Sub Log(msg As String)
+    Try
+      File.AppendAllText(logFilePath, $"{DateTime.Now:yyyy/MM/dd HH:mm:ss} {msg}{Environment.NewLine}")
+    Catch
+    End Try
   End Sub
 
   Private Async Sub Form1_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
