@@ -27,5 +27,5 @@ cp "$state/build/AutoUpdater.exe" "$www/updates.example/AutoUpdater.exe"
 echo "9.0.0.0" > "$www/updates.example/Version.txt"
 echo "Version 9.0.0.0 (stand-in update)" > "$www/updates.example/ReadMe.txt"
 
-python3 "$(dirname "$0")/standin_server.py" "$port" "$www" "$state" &
+python3 "$(dirname "$0")/standin_server.py" "$port" "$www" "$state" >"$state/server.log" 2>&1 &
 sleep 1
