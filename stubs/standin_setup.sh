@@ -9,7 +9,7 @@ www="$state/www"
 mkdir -p "$www/downloads.example" "$www/updates.example"
 if [ ! -f "$state/ca.crt" ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -keyout "$state/ca.key" -out "$state/ca.crt" \
-    -days 3650 -subj "/CN=OrderCardMaker stand-in CA" 2>/dev/null
+    -days 3650 -subj "/CN=OrderCardMaker stand-in CA $(date +%s)" 2>/dev/null
 fi
 cert-sync --user "$state/ca.crt" >/dev/null
 
