@@ -337,8 +337,6 @@ Public Class Form2
         bitImg.Dispose()
         img.Dispose()
 
-        e.Graphics.Dispose()
-
     End Sub
 
     ''' <summary>
