@@ -36,6 +36,9 @@ Public Class Form6
                 table.Rows(0)(colName) = OroshiBoxes(c).Text
             Next
             BarcordPrinter.TrySaveEnv(_env)
+            ' Activated reloads the list on Windows; Mono raises it only once, so the list is
+            ' reloaded here as well.
+            BarcordPrinter.OroshiLoad()
         End If
         Me.DialogResult = DialogResult.OK
         Me.Close()

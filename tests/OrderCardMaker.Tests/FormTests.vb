@@ -32,8 +32,6 @@ Public Class FormTests
                             d.Controls("Oroshi20").Text = "末尾卸"
                             Click(d, "OK")
                         End Sub)
-            f.Activate()
-            Invoke(f, "BarcordPrinter_Activated", f, EventArgs.Empty)
             Dim items = f.Oroshi.Items.Cast(Of String)().ToList()
             Assert.Equal("新星薬品", items(1))
             Assert.Equal("末尾卸", items.Last())
