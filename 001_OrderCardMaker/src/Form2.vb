@@ -231,6 +231,10 @@ Public Class Form2
         Try
             ' PrintDocument.Print() を呼ぶと内部で PrintController を使って印刷が開始されます
             PrintDocument1.Print()
+            ' Both bitmaps are disposed once the card is printed, not inside PrintPage: Mono draws the
+            ' page after PrintPage returns. bitImg is created only here, so each print needs a fresh capture.
+            bitImg.Dispose()
+            img.Dispose()
         Catch ex As Exception
             MessageBox.Show("印刷に失敗しました。" & vbCrLf & ex.Message, "印刷エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
@@ -313,6 +317,9 @@ Public Class Form2
 
                 accentFmt.LineAlignment = StringAlignment.Center
 
+                ' Mono clips a print page's layout rectangle away from the text, so the digits are not clipped.
+                accentFmt.FormatFlags = StringFormatFlags.NoClip
+
                 ' 囲み文字用の矩形範囲
 
                 Dim accentRect = New RectangleF(JAN_P.Location.X + zureX, JanLabel.Location.Y + zureY, CType(JAN_P.Width, Single), 18)
@@ -331,11 +338,6 @@ Public Class Form2
             e.Graphics.DrawString(Me.Label1.Text, New Font("ＭＳ Ｐ明朝", 11), Brushes.Black, Me.Label1.Location.X + zureX + 20, Me.Label1.Location.Y + zureY - 4)
         End If
 
-
-        ' Both bitmaps are disposed after one page; bitImg is created only in Print_Click, so each
-        ' print needs a fresh capture.
-        bitImg.Dispose()
-        img.Dispose()
 
     End Sub
 

@@ -3,24 +3,10 @@ Imports OrderCardMaker
 ''' <summary>The main window's jobs that rest on a search of the sample master.</summary>
 Public Class MainWindowTests
 
-    Private Shared Function Start() As BarcordPrinter
+    Friend Shared Function Start() As BarcordPrinter
         Prepare()
         MakeSampleMaster()
         Return MainForm()
-    End Function
-
-    Private Shared Sub Choose(f As BarcordPrinter, text As String, Optional index As Integer = 0)
-        Search(f, text)
-        f.lstRecord.SelectedIndex = index
-        Application.DoEvents()
-    End Sub
-
-    Private Shared Function EnvValue(column As String) As String
-        Dim ds As New DataSet()
-        Using sr As New StreamReader("Env/system.xml", Text.Encoding.GetEncoding("Shift_Jis"))
-            ds.ReadXml(sr)
-        End Using
-        Return If(ds.Tables(0).Columns.Contains(column), ds.Tables(0).Rows(0)(column).ToString(), Nothing)
     End Function
 
     <Fact>

@@ -142,6 +142,13 @@ Friend Module Ui
         Return f.lstRecord.Items.Cast(Of String)().ToArray()
     End Function
 
+    ''' <summary>Searches and chooses one of the drugs found, as a click in the list does.</summary>
+    Friend Sub Choose(f As BarcordPrinter, text As String, Optional index As Integer = 0)
+        Search(f, text)
+        f.lstRecord.SelectedIndex = index
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>One value from y.mdb, read with SQLite itself (y.mdb is a SQLite file here).</summary>
     Friend Function Scalar(sql As String) As Object
         Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=y.mdb")
@@ -154,6 +161,15 @@ Friend Module Ui
     Friend Function TipText(tip As ToolTip) As String
         Dim field = GetType(ToolTip).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).First(Function(x) x.FieldType.Name = "ToolTipWindow")
         Return CType(field.GetValue(tip), Control).Text
+    End Function
+
+    ''' <summary>One setting of Env/system.xml, or Nothing where the file has no such column.</summary>
+    Friend Function EnvValue(column As String) As String
+        Dim ds As New DataSet()
+        Using sr As New StreamReader("Env/system.xml", Text.Encoding.GetEncoding("Shift_Jis"))
+            ds.ReadXml(sr)
+        End Using
+        Return If(ds.Tables(0).Columns.Contains(column), ds.Tables(0).Rows(0)(column).ToString(), Nothing)
     End Function
 
     Friend Function Field(target As Object, name As String) As Object
