@@ -14,6 +14,11 @@ Public Class PrintTests
     Private Shared Function Preview(f As BarcordPrinter, withCard As Action(Of Form2), ParamArray dialogs As Action(Of Form)()) As String
         Dim before = Directory.GetFiles(Cards, "job-*.ps"), printed = False
         Dim answer As Action(Of Form) = Sub(d)
+                                            ' The card is captured from the screen: let X map and paint the new window first.
+                                            For i = 1 To 20
+                                                Application.DoEvents()
+                                                Threading.Thread.Sleep(25)
+                                            Next
                                             d.Refresh()
                                             Dim capture = Field(d, "bitImg")
                                             withCard(CType(d, Form2))

@@ -27,6 +27,8 @@ Public Class ServerTests
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & args) With {.WorkingDirectory = dir, .UseShellExecute = False}
         psi.EnvironmentVariables("http_proxy") = If(proxyUrl, Proxy)
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' Marks the program and what it starts, for EndPrograms.
+        psi.EnvironmentVariables("OCM_DIST") = dir
         Return Process.Start(psi)
     End Function
 
@@ -44,7 +46,7 @@ Public Class ServerTests
         For Each pidDir In Directory.GetDirectories("/proc").Where(Function(d) Path.GetFileName(d).All(AddressOf Char.IsDigit))
             Try
                 If File.ReadAllText(Path.Combine(pidDir, "cmdline")).Contains(dir) OrElse
-                   Path.GetFullPath(New DirectoryInfo(Path.Combine(pidDir, "cwd")).FullName) = dir Then
+                   File.ReadAllText(Path.Combine(pidDir, "environ")).Contains("OCM_DIST=" & dir) Then
                     Process.GetProcessById(CInt(Path.GetFileName(pidDir))).Kill()
                 End If
             Catch
