@@ -27,5 +27,29 @@ cp "$state/build/AutoUpdater.exe" "$www/updates.example/AutoUpdater.exe"
 echo "9.0.0.0" > "$www/updates.example/Version.txt"
 echo "Version 9.0.0.0 (stand-in update)" > "$www/updates.example/ReadMe.txt"
 
+# www.pmda.go.jp: its product table (see standin_server.py), one product a 販売名 with a YJ code in the
+# sample master, each package's sales-package GTIN-14 made from its JAN. The book search does not know
+# カロナール錠２００ or the two 併売品 that share one YJ code, so the program falls back to the YJ code;
+# ロキソプロフェンＮａ錠６０ｍｇ「サワイ」 has no interview form.
+python3 - "$(dirname "$0")/MEDIS_sample.csv" "$state/pmda.tsv" <<'PY'
+import csv, sys
+def gtin14(jan):
+    body = "1" + jan[:12]
+    return body + str(-sum(int(d) * (3 - 2 * (i % 2)) for i, d in enumerate(reversed(body))) % 10)
+unknown = {"カロナール錠２００", "アムロジン錠５ｍｇ", "ノルバスク錠５ｍｇ"}
+products = {}
+for r in csv.DictReader(open(sys.argv[1], encoding="cp932")):
+    if r["個別医薬品コード"]:
+        products.setdefault(r["販売名"], (r, []))[1].append(gtin14(r["ＪＡＮコード"]))
+ids = {}
+with open(sys.argv[2], "w", encoding="utf-8") as out:
+    for name, (r, gtins) in products.items():
+        yj = r["個別医薬品コード"]
+        ids[yj] = ids.get(yj, 0) + 1
+        out.write("\t".join(["%s_%d" % (yj, ids[yj]), name, r["一般名"], r["製造会社"], yj,
+                             "" if name in unknown else " ".join(gtins),
+                             "0" if name == "ロキソプロフェンＮａ錠６０ｍｇ「サワイ」" else "1"]) + "\n")
+PY
+
 python3 "$(dirname "$0")/standin_server.py" "$port" "$www" "$state" >"$state/server.log" 2>&1 &
 sleep 1
