@@ -1,8 +1,8 @@
 #!/usr/bin/env python3
 """Stand-in for the servers the programs reach over https: the y.mdb distribution server
-(downloads.example), the update server (updates.example) and the PMDA site (www.pmda.go.jp). It listens on 127.0.0.1 as an HTTP
-proxy (the programs find it through the http_proxy variable), answers CONNECT and ends TLS with a
-certificate for the requested host, signed by the stand-in certificate authority that
+(downloads.example), the update server (updates.example) and the PMDA site (www.pmda.go.jp). It
+listens on 127.0.0.1 as an HTTP proxy (the programs find it through the http_proxy variable),
+answers CONNECT and ends TLS with a certificate for the requested host, signed by the stand-in certificate authority that
 standin_setup.sh makes.
 
 Each host is served from the folder <root>/<host>: HEAD and GET, Content-Length, Last-Modified from
