@@ -645,7 +645,9 @@ Partial Public Class BarcordPrinter
                 Return False
             End If
 
-            Using connection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filePath)
+            ' OLE DB Services=-4 keeps the connection out of the pool, so closing it releases the
+            ' file before it replaces y.mdb.
+            Using connection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & filePath & ";OLE DB Services=-4")
                 connection.Open()
                 Dim columnNames As HashSet(Of String) = GetYColumnNames(connection)
                 If columnNames Is Nothing OrElse columnNames.Count = 0 Then

@@ -189,6 +189,8 @@ Public Class Form2
         '後処理
         g.ReleaseHdc(destDc)
         g2.ReleaseHdc(srcDc)
+        g2.Dispose()
+        g.Dispose()
 
 
         Dim ds As DataSet = New DataSet()
@@ -395,6 +397,9 @@ Public Class Form2
         'ImageAttributesを使用して描画
         g.DrawImage(SourceImage, _
             New Rectangle(New System.Drawing.Point(), SourceImage.Size), 0, 0, SourceImage.Width, SourceImage.Height, GraphicsUnit.Pixel, ia)
+
+        ia.Dispose()
+        g.Dispose()
 
         Return newBmp
 

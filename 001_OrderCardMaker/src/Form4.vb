@@ -5,8 +5,8 @@ Imports System.Data
 Imports System.Data.OleDb
 
 ''' <summary>
-''' Reads the drug master and price files, copies prices onto drug rows, creates y_.mdb with an
-''' empty table y and shows both tables. All of this runs on the UI thread; the worker only animates
+''' Reads the drug master and price files, copies prices onto drug rows, creates y_.mdb with the
+''' drug rows in table y and shows both tables. All of this runs on the UI thread; the worker only animates
 ''' the progress bar.
 ''' </summary>
 Public Class Form4
@@ -28,16 +28,18 @@ Public Class Form4
 
         If OFD1.ShowDialog() = DialogResult.OK Then
             Console.WriteLine(OFD1.FileName)
+        Else
+            Exit Sub
         End If
 
         Dim ExcelPath As String = Path.GetDirectoryName(OFD1.FileName)
         Dim File_Name As String = Path.GetFileName(OFD1.FileName) 'ファイル名
-        ' The Jet text driver opens the folder as the database and the file as a table. HDR=No
-        ' keeps the first line as data.
+        ' The Jet text driver opens the folder as the database and the file as a table. HDR=Yes
+        ' takes the column names from the first line, as the matching below reads them by name.
         Dim StringConnect As String = "Provider=Microsoft.Jet.OLEDB.4.0;" &
                                     "Data Source=" & ExcelPath & ";" &
                                     "Extended Properties=" & Chr(34) &
-                                    "text;HDR=No;FMT=Delimited" & Chr(34)
+                                    "text;HDR=Yes;FMT=Delimited" & Chr(34)
 
         Dim objConnect As New OleDbConnection(StringConnect)
         Dim StrSQL As String = "SELECT * FROM [" & File_Name & "]"
@@ -64,7 +66,8 @@ Public Class Form4
 
         If OFD2.ShowDialog() = DialogResult.OK Then
             Console.WriteLine(OFD2.FileName)
-
+        Else
+            Exit Sub
         End If
 
         Dim ExcelPath1 As String = Path.GetDirectoryName(OFD2.FileName)
@@ -177,7 +180,7 @@ Public Class Form4
 
             conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=./y_.mdb")
             cmd.ActiveConnection = conn
-            ' Creates the table with the columns listed, and no rows are inserted into it.
+            ' Creates the table with the columns listed; the drug rows are written into it below.
             cmd.CommandText = "CREATE TABLE y (基準番号（ＨＯＴコード） Text,処方用番号（ＨＯＴ７） Integer, 会社識別用番号 Integer,調剤用番号 Integer,物流用番号 Integer,ＪＡＮコード Text,薬価基準収載医薬品コード Text,個別医薬品コード Text,レセプト電算処理システムコード（１） Integer,レセプト電算処理システムコード（２） Text,告示名称 Text,販売名 Text,レセプト電算処理システム医薬品名 Text,規格単位 Text,包装形態 Text,包装単位数 Integer,包装単位単位 Text,包装総量数 Integer,包装総量単位 Text,区分 Text,製造会社 Text,販売会社 Text,更新区分 Integer,更新年月日 Integer,薬価 Integer)"
 
             cmd.Execute()
@@ -188,6 +191,11 @@ Public Class Form4
 
 
             Dim objCommand As System.Data.OleDb.OleDbCommand = objConnection.CreateCommand()
+            ' One row of y for each drug row, its values bound by position.
+            objCommand.CommandText = "INSERT INTO y ([" & String.Join("], [", dtTable.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName)) & "]) VALUES (" & String.Join(", ", dtTable.Columns.Cast(Of DataColumn)().Select(Function(c) "?")) & ")"
+            For Each dtColumn As DataColumn In dtTable.Columns
+                objCommand.Parameters.Add(New OleDbParameter(dtColumn.ColumnName, OleDbType.VarWChar))
+            Next
 
             Dim objAdapter As New System.Data.OleDb.OleDbDataAdapter(objCommand)
 
@@ -196,15 +204,23 @@ Public Class Form4
 
             objAdapter.UpdateCommand = objCommand
 
-            objConnection.Open()
+            ' Both connections are closed even when a write fails, so y_.mdb is not left open.
+            Try
+                objConnection.Open()
 
-            objCommand.ExecuteNonQuery()
+                For i = 0 To dtTable.Rows.Count - 1
+                    For j = 0 To dtTable.Columns.Count - 1
+                        objCommand.Parameters(j).Value = dtTable.Rows(i)(j)
+                    Next
+                    objCommand.ExecuteNonQuery()
+                Next
+            Finally
+                objAdapter.Dispose()
+                objCommand.Dispose()
+                objConnection.Dispose()
 
-            objAdapter.Dispose()
-            objCommand.Dispose()
-            objConnection.Dispose()
-
-            conn.Close()
+                conn.Close()
+            End Try
 
             cmd = Nothing
 

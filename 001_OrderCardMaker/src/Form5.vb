@@ -57,7 +57,13 @@ Public Class Form5
             Catch
             End Try
 
-            CreateMdbFromCsv(strDatabase, txtDir, txtFileName, yakkaEraInput)
+            ' A failure (the old file cannot be removed, or the CSV cannot be read in) ends the run here.
+            Try
+                CreateMdbFromCsv(strDatabase, txtDir, txtFileName, yakkaEraInput)
+            Catch ex As Exception
+                MessageBox.Show("MDB 作成に失敗しました。" & vbCrLf & ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End Try
 
             CompactMdbSafe(strDatabase)
 
@@ -87,6 +93,8 @@ Public Class Form5
         ' Catalog.Create fails when the file already exists, which is why the old file must be
         ' deleted first.
         cat.Create(strJetDb)
+        ' Released here, so that the collection at the end can finalize the catalog.
+        cat = Nothing
 
         Dim cnt As Object = Nothing
         Dim cmd As Object = Nothing
@@ -201,10 +209,25 @@ Public Class Form5
         accessCnt.Open()
 
         ' 1) CSVを y_raw へ全件取り込み（スキーマはすべてテキスト）
+        ' Without a schema.ini, the text driver types each column from its first rows and reads a
+        ' later value that does not fit as Null. A copy of the file is read beside a schema.ini that
+        ' makes every column Text, so such values reach y_error.
+        Dim importDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(importDir)
+        File.Copy(Path.Combine(txtDir, txtFileName), Path.Combine(importDir, txtFileName))
+        Dim schema As New StringBuilder("[" & txtFileName & "]" & vbCrLf & "ColNameHeader=True" & vbCrLf & "Format=CSVDelimited" & vbCrLf)
+        For i As Integer = 1 To File.ReadLines(Path.Combine(importDir, txtFileName), Encoding.GetEncoding("Shift_Jis")).First().Split(","c).Length
+            schema.AppendLine("Col" & i & "=F" & i & " Text")
+        Next
+        File.WriteAllText(Path.Combine(importDir, "schema.ini"), schema.ToString(), Encoding.GetEncoding("Shift_Jis"))
         accessCmd.CommandText = "INSERT INTO [y_raw] " &
             "SELECT * FROM [Text;" &
-            "Database=" & txtDir & "].[" & txtFileName & "]"
-        accessCmd.ExecuteNonQuery()
+            "Database=" & importDir & "].[" & txtFileName & "]"
+        Try
+            accessCmd.ExecuteNonQuery()
+        Finally
+            Directory.Delete(importDir, True)
+        End Try
 
         ' 2) 数値項目のいずれかが「値があるのに数値に変換できない」行を検出し、y_error へ退避
         Dim errCond As String =

@@ -1,7 +1,8 @@
 ' Stand-in for the Jet 4.0 OLE DB provider (Microsoft.Jet.OLEDB.4.0) behind System.Data.OleDb,
 ' compiled into the program off Windows only. The work is handed to SQLite through
 ' Mono.Data.Sqlite: a ".mdb" file is a SQLite file here, the project's Jet SQL runs as written,
-' and a [Text;Database=<folder>].[<file>] source reads that CSV file as Jet's text driver does.
+' and a [Text;Database=<folder>].[<file>] source, or [<file>] on a connection to a folder whose
+' Extended Properties say text, reads that CSV file as Jet's text driver does.
 Imports System.IO
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -48,10 +49,25 @@ Namespace Global.System.Data.OleDb
             Return m.Groups(1).Value.Trim().Trim(""""c).Replace("\"c, Path.DirectorySeparatorChar)
         End Function
 
-        ''' <summary>As Jet, opening a file that does not exist fails and creates nothing.</summary>
+        ''' <summary>The folder of a text-driver connection, whose files are its tables; else Nothing.</summary>
+        Friend TextFolder As String
+        ''' <summary>HDR: whether a text file's first line names its columns.</summary>
+        Friend TextHeader As Boolean = True
+
+        ''' <summary>
+        ''' As Jet, opening a file that does not exist fails and creates nothing. With "Extended
+        ''' Properties" text, Data Source is a folder that must exist.
+        ''' </summary>
         Public Sub Open()
             Dim file As String = DataSourcePath(ConnectionString)
-            If Not IO.File.Exists(file) Then Throw New FileNotFoundException("ファイル '" & file & "' が見つかりませんでした。", file)
+            If Regex.IsMatch(ConnectionString, "Extended Properties\s*=\s*""?text", RegexOptions.IgnoreCase) Then
+                If Not Directory.Exists(file) Then Throw New DirectoryNotFoundException("'" & file & "' は有効なパスではありません。")
+                TextFolder = file
+                TextHeader = Not Regex.IsMatch(ConnectionString, "HDR\s*=\s*No", RegexOptions.IgnoreCase)
+                file = ":memory:"
+            ElseIf Not IO.File.Exists(file) Then
+                Throw New FileNotFoundException("ファイル '" & file & "' が見つかりませんでした。", file)
+            End If
             Dim c As New SqliteConnection("Data Source=" & file)
             c.Open()
             Sqlite = c
@@ -142,6 +158,11 @@ Namespace Global.System.Data.OleDb
             sql = Regex.Replace(sql, "\[Text;\s*Database=([^\]]*)\]\.\[([^\]]*)\]",
                                 Function(m) TextSource.Load(Connection.Sqlite, Path.Combine(m.Groups(1).Value.Replace("\"c, Path.DirectorySeparatorChar), m.Groups(2).Value)),
                                 RegexOptions.IgnoreCase)
+            If Connection.TextFolder IsNot Nothing Then
+                sql = Regex.Replace(sql, "FROM\s+\[([^\]]*)\]",
+                                    Function(m) "FROM " & TextSource.Load(Connection.Sqlite, Path.Combine(Connection.TextFolder, m.Groups(1).Value), Connection.TextHeader),
+                                    RegexOptions.IgnoreCase)
+            End If
             Dim cmd As New SqliteCommand(sql, Connection.Sqlite)
             For Each p As OleDbParameter In Parameters
                 cmd.Parameters.Add(New SqliteParameter() With {.Value = If(p.Value, DBNull.Value)})
@@ -248,13 +269,15 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>
         ''' Fills a temporary table from the file and returns its name. The first line names the
-        ''' columns, every value is text, an empty field is NULL, and the file is read as Shift_JIS.
+        ''' columns, or with hasHeader False (HDR=No) is data and the columns are F1, F2, …; every
+        ''' value is text, an empty field is NULL, and the file is read as Shift_JIS.
         ''' </summary>
-        Friend Shared Function Load(db As SqliteConnection, file As String) As String
+        Friend Shared Function Load(db As SqliteConnection, file As String, Optional hasHeader As Boolean = True) As String
             Dim lines As String() = IO.File.ReadAllLines(file, Encoding.GetEncoding("Shift_Jis"))
             Dim header As List(Of String) = SplitCsvLine(lines(0))
+            If Not hasHeader Then lines = {""}.Concat(lines).ToArray()
             Dim table As String = "temp.""text_" & Guid.NewGuid().ToString("N") & """"
-            Dim quoted = header.Select(Function(h, i) """" & If(h = "", "F" & (i + 1).ToString(), h).Replace("""", """""") & """ TEXT")
+            Dim quoted = header.Select(Function(h, i) """" & If(h = "" OrElse Not hasHeader, "F" & (i + 1).ToString(), h).Replace("""", """""") & """ TEXT")
             Using cmd As New SqliteCommand("CREATE TABLE " & table & " (" & String.Join(",", quoted) & ")", db)
                 cmd.ExecuteNonQuery()
             End Using

@@ -1,6 +1,6 @@
 Imports OrderCardMaker
 
-''' <summary>The drug master through the Jet stand-in: MDB作成, the search, start-up validation.</summary>
+''' <summary>The drug master through the Jet stand-in: MDB作成, Form4's y_.mdb, the search, start-up validation.</summary>
 Public Class JetTests
 
     <Fact>
@@ -110,6 +110,72 @@ Public Class JetTests
             Assert.False(Invoke(f, "ValidateYMaster", Path.GetFullPath("small.mdb")))
         Finally
             CloseMain()
+        End Try
+    End Sub
+
+    Private Shared ReadOnly ShiftJis As Text.Encoding = Text.Encoding.GetEncoding("Shift_Jis")
+
+    ''' <summary>
+    ''' The sample master in the layout of MEDIS's HOT code file (its first 24 columns), and a price
+    ''' file without a header line: each price code in column 31 and its price in column 11.
+    ''' </summary>
+    Private Shared Function HotAndPriceFiles() As String()
+        Dim dir = Path.GetFullPath("form4")
+        Directory.CreateDirectory(dir)
+        Dim rows = File.ReadAllLines("MEDIS_sample.csv", ShiftJis).Select(Function(l) l.Split(","c)).ToList()
+        File.WriteAllLines(Path.Combine(dir, "MEDIS.TXT"), rows.Select(Function(r) String.Join(",", r.Take(24))), ShiftJis)
+        Dim priced = rows.Skip(1).Where(Function(r) r(6) <> "" AndAlso IsNumeric(r(24))).GroupBy(Function(r) r(6))
+        File.WriteAllLines(Path.Combine(dir, "y.csv"), priced.Select(Function(g) String.Join(",", Enumerable.Range(0, 32).Select(Function(i) If(i = 11, g.First()(24), If(i = 31, g.Key, "x"))))), ShiftJis)
+        Return {Path.Combine(dir, "MEDIS.TXT"), Path.Combine(dir, "y.csv")}
+    End Function
+
+    <Fact>
+    Public Sub MdbCreationFromAFileOfAnotherLayoutStopsWithAMessage()
+        Prepare()
+        Dim f5 = Global.OrderCardMaker.My.MyProject.Forms.Form5
+        f5.Show()
+        Try
+            Dim seen = WithAnswers(Sub() f5.Button1.PerformClick(), Fill(HotAndPriceFiles()(0), "Open"), Fill("R07", "OK"), Dismiss)
+            Assert.Contains(seen, Function(s) s.StartsWith("エラー") AndAlso s.Contains("MDB 作成に失敗しました。"))
+            Assert.DoesNotContain(seen, Function(s) s.Contains("MDB 作成が完了しました。"))
+        Finally
+            f5.Close()
+            MakeSampleMaster(again:=True)
+        End Try
+    End Sub
+
+    ''' <summary>Form4: the prices matched onto the HOT code file's rows go into y_.mdb and both grids.</summary>
+    <Fact>
+    Public Sub Form4WritesTheMatchedPricesIntoTheNewDatabase()
+        Prepare()
+        Dim files = HotAndPriceFiles()
+        Dim f4 = Global.OrderCardMaker.My.MyProject.Forms.Form4
+        f4.Show()
+        Try
+            ' Cancelling either file dialog stops the run before anything is made.
+            If File.Exists("y_.mdb") Then File.Delete("y_.mdb")
+            WithAnswers(Sub() f4.Button1.PerformClick(), Dismiss)
+            WithAnswers(Sub() f4.Button1.PerformClick(), Fill(files(0), "Open"), Dismiss)
+            Assert.False(File.Exists("y_.mdb"))
+            Assert.True(f4.Button1.Enabled)
+
+            WithAnswers(Sub() f4.Button1.PerformClick(), Fill(files(0), "Open"), Fill(files(1), "Open"))
+            Assert.Equal(15L, Scalar("SELECT COUNT(*) FROM y", "y_.mdb"))
+            ' y's 薬価 column is an Integer.
+            Assert.Equal(10L, Scalar("SELECT 薬価 FROM y WHERE ＪＡＮコード = '4987123000031'", "y_.mdb"))
+            Assert.Equal("ロキソニン錠６０ｍｇ", Scalar("SELECT 販売名 FROM y WHERE ＪＡＮコード = '4987123000031'", "y_.mdb"))
+            Dim drugs = CType(f4.DataGridView1.DataSource, DataTable)
+            Assert.Equal(15, drugs.Rows.Count)
+            Assert.Equal("10.1", drugs.Rows(2)("薬価"))
+            Assert.Equal(9, CType(f4.DataGridView2.DataSource, DataTable).Rows.Count)
+        Finally
+            f4.Button2.PerformClick()
+            Dim until = DateTime.Now.AddSeconds(5)
+            While Not f4.Button1.Enabled AndAlso DateTime.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            f4.Close()
         End Try
     End Sub
 

@@ -149,9 +149,9 @@ Friend Module Ui
         Application.DoEvents()
     End Sub
 
-    ''' <summary>One value from y.mdb, read with SQLite itself (y.mdb is a SQLite file here).</summary>
-    Friend Function Scalar(sql As String) As Object
-        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=y.mdb")
+    ''' <summary>One value from y.mdb or another database, read with SQLite itself (y.mdb is a SQLite file here).</summary>
+    Friend Function Scalar(sql As String, Optional database As String = "y.mdb") As Object
+        Using cn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & database)
             cn.Open()
             Return New Mono.Data.Sqlite.SqliteCommand(sql, cn).ExecuteScalar()
         End Using
