@@ -6,8 +6,8 @@ Imports System.Data.OleDb
 
 ''' <summary>
 ''' Reads the drug master and price files, copies prices onto drug rows, creates y_.mdb with the
-''' drug rows in table y and shows both tables. All of this runs on the UI thread; the worker only animates
-''' the progress bar.
+''' drug rows in table y and shows both tables. All of this runs on the UI thread; the worker only
+''' animates the progress bar.
 ''' </summary>
 Public Class Form4
 
@@ -191,7 +191,7 @@ Public Class Form4
 
 
             Dim objCommand As System.Data.OleDb.OleDbCommand = objConnection.CreateCommand()
-            ' One row of y for each drug row, its values bound by position.
+            ' One row of y for each drug row: its columns by name, its values as parameters.
             objCommand.CommandText = "INSERT INTO y ([" & String.Join("], [", dtTable.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName)) & "]) VALUES (" & String.Join(", ", dtTable.Columns.Cast(Of DataColumn)().Select(Function(c) "?")) & ")"
             For Each dtColumn As DataColumn In dtTable.Columns
                 objCommand.Parameters.Add(New OleDbParameter(dtColumn.ColumnName, OleDbType.VarWChar))
