@@ -369,7 +369,7 @@ Partial Public Class BarcordPrinter
     ''' same order and length. Every failure returns "". Pass showError False to suppress the
     ''' message boxes.
     ''' </summary>
-    Private Function GS1Function2(Optional showError As Boolean = True) As String
+    Private Function GetPmdaGtin14ForSelectedPackage(Optional showError As Boolean = True) As String
         Dim index As Integer = lstRecord.SelectedIndex
         If index < 0 OrElse index >= _hits.Count Then
             If showError Then

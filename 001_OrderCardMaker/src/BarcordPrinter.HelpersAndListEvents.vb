@@ -517,11 +517,11 @@ Partial Public Class BarcordPrinter
             Return
         End If
 
-        Dim dtTavle As System.Data.DataTable = dtSet.Tables(0)
+        Dim envTable As System.Data.DataTable = dtSet.Tables(0)
         ' Settings columns are named by YJ code, and the value comes from the first row. Label4
         ' shows when there is no entry for this code.
-        If dtTavle.Columns.Contains(KCode) Then
-            TextBox1.Text = dtTavle.Rows(0).Item(KCode).ToString()
+        If envTable.Columns.Contains(KCode) Then
+            TextBox1.Text = envTable.Rows(0).Item(KCode).ToString()
             Label4.Visible = False
         Else
             TextBox1.Text = ""
@@ -540,10 +540,10 @@ Partial Public Class BarcordPrinter
         End If
     End Sub
     Private Sub kikaku_SelectedIndexChanged(sender As Object, e As EventArgs) Handles kikaku.SelectedIndexChanged
-        Dim druIdx As Integer = lstRecord.SelectedIndex
-        If druIdx < 0 OrElse druIdx >= _hits.Count Then Exit Sub
+        Dim drugIdx As Integer = lstRecord.SelectedIndex
+        If drugIdx < 0 OrElse drugIdx >= _hits.Count Then Exit Sub
 
-        Dim hit As DrugHit = _hits(druIdx)
+        Dim hit As DrugHit = _hits(drugIdx)
 
         Dim kikakuIdx As Integer = kikaku.SelectedIndex
         ' Kikaku list positions must line up with hit.Kikaku.

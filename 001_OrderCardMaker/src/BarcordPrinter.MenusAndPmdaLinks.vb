@@ -422,7 +422,7 @@ Partial Public Class BarcordPrinter
     End Sub
 
     Private Sub PMDAdeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PMDAdeToolStripMenuItem.Click
-        OpenPmdaRelatedDocumentsForSelectedDrug(GS1Function(False))
+        OpenPmdaRelatedDocumentsForSelectedDrug(GetPmdaGtin14ForSelectedDrug(False))
     End Sub
 
     ''' <summary>
@@ -451,7 +451,7 @@ Partial Public Class BarcordPrinter
     ''' </summary>
     ''' <param name="showError">失敗時にMessageBoxへ表示するかどうか</param>
     ''' <returns>外部検索に使う販売包装GTIN14文字列。失敗時は空文字</returns>
-    Private Function GS1Function(Optional showError As Boolean = True) As String
+    Private Function GetPmdaGtin14ForSelectedDrug(Optional showError As Boolean = True) As String
         ' The selected package wins if it yields a code; otherwise the first package with a usable
         ' code is used. Callers pass showError False and show their own message when the result is
         ' empty.
@@ -487,7 +487,7 @@ Partial Public Class BarcordPrinter
     End Function
 
     Private Sub PMDAで関連文書を表示ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PMDAで関連文書を表示ToolStripMenuItem.Click
-        OpenPmdaRelatedDocumentsForSelectedDrug(GS1Function2(False))
+        OpenPmdaRelatedDocumentsForSelectedDrug(GetPmdaGtin14ForSelectedPackage(False))
     End Sub
 
     Private Sub SetupPmdaDocumentMenuItems()

@@ -2,7 +2,7 @@ Partial Public Class BarcordPrinter
     Inherits System.Windows.Forms.Form
 
     Private Async Sub PMDAで添付文書を表示ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PMDAで添付文書を表示ToolStripMenuItem.Click
-        Await OpenPmdaPackageInsertWithFallbackAsync(GS1Function2(False))
+        Await OpenPmdaPackageInsertWithFallbackAsync(GetPmdaGtin14ForSelectedPackage(False))
     End Sub
 
     Private Async Sub PmdaInterviewFormMenuItem_Click(sender As Object, e As EventArgs)

@@ -204,36 +204,36 @@ Partial Public Class BarcordPrinter
         If kana <> "" Then
             Dim bestName As String = ""
             Dim bestLen As Integer = Integer.MaxValue
-            Dim firedCount As New Dictionary(Of String, Boolean)
+            Dim matchedNames As New Dictionary(Of String, Boolean)
 
             For Each kvp As KeyValuePair(Of String, String) In _tsumuraMap
-                Dim keyKey As String = kvp.Key
-                Dim nameKey As String = kvp.Value
+                Dim mapKey As String = kvp.Key
+                Dim officialName As String = kvp.Value
 
                 Dim dummyNo As Integer
                 ' Number keys are left out of the prefix search, so only name and reading keys can
                 ' match here.
-                If keyKey.Length = 3 AndAlso Integer.TryParse(keyKey, dummyNo) Then
+                If mapKey.Length = 3 AndAlso Integer.TryParse(mapKey, dummyNo) Then
                     Continue For
                 End If
 
-                If keyKey.StartsWith(kana, StringComparison.Ordinal) Then
-                    If nameKey IsNot Nothing AndAlso nameKey <> "" Then
-                        If Not firedCount.ContainsKey(nameKey) Then
-                            firedCount.Add(nameKey, True)
+                If mapKey.StartsWith(kana, StringComparison.Ordinal) Then
+                    If officialName IsNot Nothing AndAlso officialName <> "" Then
+                        If Not matchedNames.ContainsKey(officialName) Then
+                            matchedNames.Add(officialName, True)
                         End If
 
                         ' The shortest matching key wins. On equal lengths, the first one
                         ' enumerated is kept.
-                        If keyKey.Length < bestLen Then
-                            bestLen = keyKey.Length
-                            bestName = nameKey
+                        If mapKey.Length < bestLen Then
+                            bestLen = mapKey.Length
+                            bestName = officialName
                         End If
                     End If
                 End If
             Next
 
-            If firedCount.Count >= 1 Then
+            If matchedNames.Count >= 1 Then
                 Return bestName
             End If
         End If
@@ -285,7 +285,7 @@ Partial Public Class BarcordPrinter
 #End Region
 
     Private Sub SerchText_KeyPress(sender As Object, e As KeyPressEventArgs) Handles SerchText.KeyPress
-        If e.KeyChar = ChrW(13) Then
+        If e.KeyChar = ControlChars.Cr Then
             CSerch()
             e.Handled = True
         End If

@@ -4,7 +4,7 @@ Imports System.Data.OleDb
 Partial Public Class BarcordPrinter
     Inherits System.Windows.Forms.Form
 
-    ' ▼追加：検索結果（y.mdb → List(Of DrugHit)）
+    ' 検索結果（y.mdb → List(Of DrugHit)）
 
     Private Sub CSerch()
         Me.Text = "医療用医薬品 発注カードメーカー　(検索中)"
@@ -349,67 +349,67 @@ TyusiSochi:
 
                     ' This text is the grouping key as well as the list label. The same brand with
                     ' a different prefix, or with CheckBox3 toggled, forms a separate group.
-                    Dim s3 As String = ks & gohatsuS3 & hanbai
+                    Dim displayName As String = ks & gohatsuS3 & hanbai
 
 
-                    Dim hanb As String = SafeReaderString(rd, "包装単位単位").Trim
-                    Dim yanka As String
-                    Dim yanka1 As String
-                    Dim eishi As String
-                    If hanb = "" Then
-                        yanka1 = ""
+                    Dim packageUnit As String = SafeReaderString(rd, "包装単位単位").Trim
+                    Dim yakkaText As String
+                    Dim unitSuffix As String
+                    Dim yakkaFormatted As String
+                    If packageUnit = "" Then
+                        unitSuffix = ""
                     Else
-                        yanka1 = "/" & hanb
+                        unitSuffix = "/" & packageUnit
                     End If
 
-                    Dim _yanka As Decimal
+                    Dim yakkaValue As Decimal
                     ' Format "#,##0.00" with a unit suffix turns 1234.5 with 錠 into "1,234.50/錠".
                     ' A missing or unreadable price shows "無し".
-                    If TrySafeReaderDecimal(rd, "薬価", _yanka) = True Then
-                        eishi = Format(_yanka, "#,##0.00")
-                        yanka = eishi & yanka1
+                    If TrySafeReaderDecimal(rd, "薬価", yakkaValue) = True Then
+                        yakkaFormatted = Format(yakkaValue, "#,##0.00")
+                        yakkaText = yakkaFormatted & unitSuffix
                     Else
-                        yanka = "無し"
+                        yakkaText = "無し"
                     End If
 
 
-                    Dim kyuyanka As String
-                    Dim _kyuyanka As Decimal
-                    If TrySafeReaderDecimal(rd, "旧薬価", _kyuyanka) = True Then
-                        Dim eoshi As String = Format(_kyuyanka, "#,##0.00")
-                        kyuyanka = eoshi & yanka1
+                    Dim oldYakkaText As String
+                    Dim oldYakkaValue As Decimal
+                    If TrySafeReaderDecimal(rd, "旧薬価", oldYakkaValue) = True Then
+                        Dim oldYakkaFormatted As String = Format(oldYakkaValue, "#,##0.00")
+                        oldYakkaText = oldYakkaFormatted & unitSuffix
                     Else
-                        kyuyanka = "無し"
+                        oldYakkaText = "無し"
                     End If
 
 
                     Dim hit As DrugHit = Nothing
                     ' Group-level fields come only from the first row for each key, in ORDER BY
                     ' order. Later rows with the same key only add a package entry.
-                    If hitsDict.TryGetValue(s3, hit) = False Then
+                    If hitsDict.TryGetValue(displayName, hit) = False Then
                         hit = New DrugHit()
 
-                        ' ▼追加：レセプト電算処理システムコード
+                        ' レセプト電算処理システムコード
                         hit.ReceiptCode = SafeReaderString(rd, "レセプト電算処理システムコード（１）").Trim
                         If hit.ReceiptCode = "" Then
                             hit.ReceiptCode = "無し"
                         End If
 
-                        '追加：　HotCode
+                        ' HotCode
                         hit.HotCode = SafeReaderString(rd, "基準番号（ＨＯＴコード）").Trim
                         If hit.HotCode = "" Then
                             hit.HotCode = "無し"
                         End If
 
-                        ' ▼追加：選定療養費
+                        ' 選定療養費
                         hit.SenteiRyouyouhi = SafeReaderString(rd, "選定療養費").Trim
 
 
-                        hit.DisplayName = s3
+                        hit.DisplayName = displayName
                         hit.HanbaiName = hanbai
                         hit.IppanName = ippan
-                        hit.YakkaText = yanka
-                        hit.OldYakkaText = kyuyanka
+                        hit.YakkaText = yakkaText
+                        hit.OldYakkaText = oldYakkaText
                         hit.YakkaCode = If(yakkacodeStr = "", "無し", yakkacodeStr)
                         hit.YjCode = If(yjcodeStr = "", "無し", yjcodeStr)
 
@@ -421,7 +421,7 @@ TyusiSochi:
 
                         hit.LatestKikakuIndex = 0           ' 基本は 0
 
-                        hitsDict.Add(s3, hit)
+                        hitsDict.Add(displayName, hit)
                         _hits.Add(hit)
                     End If
 
@@ -448,7 +448,7 @@ TyusiSochi:
                         End If
                     End If
 
-                    Dim tanisuSrt As Double = SafeReaderDouble(rd, "包装単位数", 0)
+                    Dim tanisu As Double = SafeReaderDouble(rd, "包装単位数", 0)
                     Dim soryou As Double = SafeReaderDouble(rd, "包装総量数", 0)
                     Dim sourotani As String = SafeReaderString(rd, "包装総量単位").Trim
                     Dim sourotanisuu As String = SafeReaderString(rd, "包装総量数").Trim
@@ -472,29 +472,29 @@ TyusiSochi:
                     ' unit count of 0 or equal to the total, it is total, unit and form. With an
                     ' exact multiple it becomes, for example, 10 and 100 錠 PTP → "10錠×10PTP".
                     ' Otherwise 10 and 105 → "10錠×（全量105錠） PTP".
-                    If sourotanisuu = "" AndAlso tanisuSrt = 0.0 AndAlso soryou = 0.0 Then
+                    If sourotanisuu = "" AndAlso tanisu = 0.0 AndAlso soryou = 0.0 Then
                         hoso = housoukeitae
                         dsp = kousindate & "   " & hoso & "   " & hanbaiKaisha & "  " & gohatsuS2 & " 　" & senteiMemo
-                    ElseIf tanisuSrt = 0.0 OrElse tanisuSrt = soryou Then
+                    ElseIf tanisu = 0.0 OrElse tanisu = soryou Then
                         hoso = sourotanisuu & sourotani & housoukeitae
                         dsp = kousindate & "   " & hoso & "   " & hanbaiKaisha & "  " & gohatsuS2 & " 　" & senteiMemo
-                    ElseIf tanisuSrt <> 0.0 AndAlso soryou <> 0.0 AndAlso soryou / tanisuSrt = Int(soryou / tanisuSrt) Then
-                        Dim wariateC As Integer = CInt(soryou / tanisuSrt)
-                        hoso = tanisuSrt & sourotani & "×" & wariateC & housoukeitae
+                    ElseIf tanisu <> 0.0 AndAlso soryou <> 0.0 AndAlso soryou / tanisu = Int(soryou / tanisu) Then
+                        Dim wariateC As Integer = CInt(soryou / tanisu)
+                        hoso = tanisu & sourotani & "×" & wariateC & housoukeitae
                         dsp = kousindate & "   " & hoso & "   " & hanbaiKaisha & "  　" & gohatsuS2 & " 　" & senteiMemo
                     Else
-                        hoso = tanisuSrt & sourotani & "×（全量" & soryou & sourotani & "） " & housoukeitae
+                        hoso = tanisu & sourotani & "×（全量" & soryou & sourotani & "） " & housoukeitae
                         dsp = kousindate & "   " & hoso & "   " & hanbaiKaisha & "  　" & gohatsuS2 & " 　" & senteiMemo
                     End If
 
                     'バーコード用　薬価記入
-                    Dim yanka12 As String
+                    Dim barcodeYakkaText As String
                     ' The barcode price is read again with the same formatting as the list price.
-                    If TrySafeReaderDecimal(rd, "薬価", _yanka) Then
-                        Dim eishi12 As String = Format(_yanka, "#,##0.00")
-                        yanka12 = eishi12 & yanka1
+                    If TrySafeReaderDecimal(rd, "薬価", yakkaValue) Then
+                        Dim barcodeYakkaFormatted As String = Format(yakkaValue, "#,##0.00")
+                        barcodeYakkaText = barcodeYakkaFormatted & unitSuffix
                     Else
-                        yanka12 = "無し"
+                        barcodeYakkaText = "無し"
                     End If
 
 
@@ -505,7 +505,7 @@ TyusiSochi:
                     ' combo box.
                     item.DisplayTail = dsp          ' 後半からスタート（JANなし）
                     item.DisplayText = jan & dsp   ' コンボボックス表示（JAN13付き）
-                    item.YakkaText = yanka12
+                    item.YakkaText = barcodeYakkaText
                     item.Seizou = hanbaiKaisha
                     item.HousouText = hoso
                     hit.Kikaku.Add(item)
@@ -583,10 +583,10 @@ TyusiSochi:
             Dim key As String = kv.Key
             Dim normalizedName As String = kv.Value
 
-            Dim noLike As Integer
+            Dim numericKey As Integer
             ' Three-digit numeric keys are skipped in partial matching, so a reading fragment only
             ' matches reading keys.
-            If key.Length = 3 AndAlso Integer.TryParse(key, noLike) Then
+            If key.Length = 3 AndAlso Integer.TryParse(key, numericKey) Then
                 Continue For
             End If
 
@@ -603,8 +603,8 @@ TyusiSochi:
             Dim key As String = kv.Key
             Dim normalizedName As String = kv.Value
 
-            Dim noLike As Integer
-            If key.Length = 3 AndAlso Integer.TryParse(key, noLike) Then
+            Dim numericKey As Integer
+            If key.Length = 3 AndAlso Integer.TryParse(key, numericKey) Then
                 Continue For
             End If
 

@@ -93,6 +93,6 @@ Partial Public Class BarcordPrinter
     ''' surfaces on the UI context instead of being returned to a caller.
     ''' </summary>
     Private Async Sub 添付文書を検索ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 添付文書を検索ToolStripMenuItem.Click
-        Await OpenPmdaPackageInsertWithFallbackAsync(GS1Function(False))
+        Await OpenPmdaPackageInsertWithFallbackAsync(GetPmdaGtin14ForSelectedDrug(False))
     End Sub
 End Class

@@ -1,7 +1,4 @@
 Imports System.Data.OleDb
-Imports OrderCardMaker.Common.DtoDtos
-Imports OrderCardMaker.Common.Utils
-Imports OrderCardMaker.DbSchema
 Imports System.Runtime.InteropServices
 
 

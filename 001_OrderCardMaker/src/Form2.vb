@@ -59,8 +59,8 @@ Public Class Form2
 
         ' プリンタ一覧をComboBox1にセット（印刷デバイスは表示名で扱う）
         ComboBox1.Items.Clear()
-        For Each pkInstalledPrinters As String In PrinterSettings.InstalledPrinters
-            ComboBox1.Items.Add(pkInstalledPrinters)
+        For Each printerName As String In PrinterSettings.InstalledPrinters
+            ComboBox1.Items.Add(printerName)
         Next
 
         ' ===== system.xml から最後に選択されていたプリンタ名を復元して選択 =====
@@ -178,17 +178,16 @@ Public Class Form2
         Dim g2 As Graphics = Graphics.FromImage(bitImg)
 
         'デバイスコンテキストを取得する
-        Dim destDc As IntPtr = g.GetHdc()
-        ' The names are reversed from BitBlt's roles: srcDc belongs to the bitmap and receives the
-        ' copy, while destDc belongs to the panel and is read.
-        Dim srcDc As IntPtr = g2.GetHdc()
+        Dim panelDc As IntPtr = g.GetHdc()
+        ' bitmapDc receives the copy, and panelDc is read.
+        Dim bitmapDc As IntPtr = g2.GetHdc()
 
         'Bitmapに描画する
-        BitBlt(srcDc, 0, 0, JAN_P.ClientRectangle.Width, JAN_P.ClientRectangle.Height, destDc, 0, 0, SRCCOPY)
+        BitBlt(bitmapDc, 0, 0, JAN_P.ClientRectangle.Width, JAN_P.ClientRectangle.Height, panelDc, 0, 0, SRCCOPY)
 
         '後処理
-        g.ReleaseHdc(destDc)
-        g2.ReleaseHdc(srcDc)
+        g.ReleaseHdc(panelDc)
+        g2.ReleaseHdc(bitmapDc)
         g2.Dispose()
         g.Dispose()
 
@@ -313,20 +312,20 @@ Public Class Form2
 
         Using jFont = New Font("ＭＳ ゴシック", 10)
 
-            Using accentFmt = New StringFormat()
+            Using janLabelFormat = New StringFormat()
 
-                accentFmt.Alignment = StringAlignment.Center
+                janLabelFormat.Alignment = StringAlignment.Center
 
-                accentFmt.LineAlignment = StringAlignment.Center
+                janLabelFormat.LineAlignment = StringAlignment.Center
 
                 ' Mono clips a print page's layout rectangle away from the text, so the digits are not clipped.
-                accentFmt.FormatFlags = StringFormatFlags.NoClip
+                janLabelFormat.FormatFlags = StringFormatFlags.NoClip
 
                 ' 囲み文字用の矩形範囲
 
-                Dim accentRect = New RectangleF(JAN_P.Location.X + zureX, JanLabel.Location.Y + zureY, CType(JAN_P.Width, Single), 18)
+                Dim janLabelRect = New RectangleF(JAN_P.Location.X + zureX, JanLabel.Location.Y + zureY, JAN_P.Width, 18)
 
-                e.Graphics.DrawString(Me.JanLabel.Text, jFont, Brushes.Black, accentRect, accentFmt)
+                e.Graphics.DrawString(Me.JanLabel.Text, jFont, Brushes.Black, janLabelRect, janLabelFormat)
 
             End Using
 
@@ -347,11 +346,11 @@ Public Class Form2
     ''' The barcode is redrawn on every paint from Jancode, which is read at load. IsGtin14Display
     ''' chooses GTIN-14 or EAN-13.
     ''' </summary>
-    Private Sub JAN_P_Paint(sender As Object, e As Windows.Forms.PaintEventArgs) Handles JAN_P.Paint, JAN_P.Paint
+    Private Sub JAN_P_Paint(sender As Object, e As Windows.Forms.PaintEventArgs) Handles JAN_P.Paint
         Dim bounds As New System.Drawing.Rectangle(0, 0, JAN_P.ClientSize.Width, JAN_P.ClientSize.Height)
 
         ' GTIN-14 表示の判定
-        If (BarcordPrinter.IsGtin14Display) Then
+        If BarcordPrinter.IsGtin14Display Then
             ' GTIN-14の描画
             Gs1DataBarLimitedRenderer.Draw(Jancode, e.Graphics, bounds, False)
         Else
@@ -379,17 +378,17 @@ Public Class Form2
             New System.Drawing.Imaging.ColorMatrix()
 
         '均等係数によるグレースケール化
-        cm.Matrix00 = CSng(0.333)
-        cm.Matrix01 = CSng(0.333)
-        cm.Matrix02 = CSng(0.333)
-        cm.Matrix10 = CSng(0.333)
-        cm.Matrix11 = CSng(0.333)
-        cm.Matrix12 = CSng(0.333)
-        cm.Matrix20 = CSng(0.333)
-        cm.Matrix21 = CSng(0.333)
-        cm.Matrix22 = CSng(0.333)
-        cm.Matrix33 = CSng(1)
-        cm.Matrix44 = CSng(1)
+        cm.Matrix00 = 0.333F
+        cm.Matrix01 = 0.333F
+        cm.Matrix02 = 0.333F
+        cm.Matrix10 = 0.333F
+        cm.Matrix11 = 0.333F
+        cm.Matrix12 = 0.333F
+        cm.Matrix20 = 0.333F
+        cm.Matrix21 = 0.333F
+        cm.Matrix22 = 0.333F
+        cm.Matrix33 = 1
+        cm.Matrix44 = 1
 
 
         ia.SetColorMatrix(cm)

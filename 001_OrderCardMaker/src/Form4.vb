@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.ComponentModel
 Imports System.Threading
-Imports System.Data
 Imports System.Data.OleDb
 
 ''' <summary>
@@ -32,12 +31,12 @@ Public Class Form4
             Exit Sub
         End If
 
-        Dim ExcelPath As String = Path.GetDirectoryName(OFD1.FileName)
+        Dim FolderPath As String = Path.GetDirectoryName(OFD1.FileName)
         Dim File_Name As String = Path.GetFileName(OFD1.FileName) 'ファイル名
         ' The Jet text driver opens the folder as the database and the file as a table. HDR=Yes
         ' takes the column names from the first line, as the matching below reads them by name.
         Dim StringConnect As String = "Provider=Microsoft.Jet.OLEDB.4.0;" &
-                                    "Data Source=" & ExcelPath & ";" &
+                                    "Data Source=" & FolderPath & ";" &
                                     "Extended Properties=" & Chr(34) &
                                     "text;HDR=Yes;FMT=Delimited" & Chr(34)
 
@@ -70,10 +69,10 @@ Public Class Form4
             Exit Sub
         End If
 
-        Dim ExcelPath1 As String = Path.GetDirectoryName(OFD2.FileName)
+        Dim FolderPath1 As String = Path.GetDirectoryName(OFD2.FileName)
         Dim File_Name1 As String = Path.GetFileName(OFD2.FileName) 'ファイル名
         Dim StringConnect1 As String = "Provider=Microsoft.Jet.OLEDB.4.0;" &
-                                    "Data Source=" & ExcelPath1 & ";" &
+                                    "Data Source=" & FolderPath1 & ";" &
                                     "Extended Properties=" & Chr(34) &
                                     "text;HDR=No;FMT=Delimited" & Chr(34)
 
