@@ -9,8 +9,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class BarcordPrinter
     Inherits System.Windows.Forms.Form
 
-    'Windows フォーム デザイナーで必要です。
-
     ''' <summary>
     ''' Script and style blocks are removed before the general tag strip so their contents do not
     ''' survive as text. The lazy match spans newlines and stops at the first closing tag.

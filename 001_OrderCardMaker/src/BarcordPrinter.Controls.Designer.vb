@@ -52,7 +52,7 @@ Partial Class BarcordPrinter
     Friend WithEvents ListBox4 As System.Windows.Forms.ListBox
     Friend WithEvents ListBox5 As System.Windows.Forms.ListBox
     Friend WithEvents 一般名で検索ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ListBox6 As System.Windows.Forms.ListBox
 End Class

@@ -17,25 +17,25 @@ Partial Class BarcordPrinter
         Me.薬価をコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.YJコードをコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.薬価基準収載医薬品コードをコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem4 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator4 = New System.Windows.Forms.ToolStripSeparator()
         Me.旧薬価をコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.レセプト電算コードをコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HOTコードをコピーToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
         Me.一般名で検索ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator()
         Me.添付文書を検索ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.PMDAdeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem6 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator6 = New System.Windows.Forms.ToolStripSeparator()
         Me.クリアToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.kikaku = New System.Windows.Forms.ListBox()
         Me.ContextMenuStrip3 = New System.Windows.Forms.ContextMenuStrip(Me.components)
-        Me.ToolStripMenuItem5 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.手動作成で編集ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator()
         Me.PMDAで添付文書を表示ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.PMDAで関連文書を表示ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem7 = New System.Windows.Forms.ToolStripSeparator()
-        Me.ToolStripMenuItem15 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripSeparator7 = New System.Windows.Forms.ToolStripSeparator()
+        Me.クリアToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem()
         Me.SerchText = New System.Windows.Forms.TextBox()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.yakka = New System.Windows.Forms.Label()
@@ -55,7 +55,7 @@ Partial Class BarcordPrinter
         Me.クリアCToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.手動作成ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.発注先編集HToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuItem3 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.表示VToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.GTIN14表示ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.JANコードに変更ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.旧薬価をチップメニューに表示ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -128,7 +128,7 @@ Partial Class BarcordPrinter
         '
         'ContextMenuStrip1
         '
-        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.医薬品名称をコピーToolStripMenuItem, Me.一般名をコピーToolStripMenuItem, Me.薬価をコピーToolStripMenuItem, Me.YJコードをコピーToolStripMenuItem, Me.薬価基準収載医薬品コードをコピーToolStripMenuItem, Me.ToolStripMenuItem4, Me.旧薬価をコピーToolStripMenuItem, Me.レセプト電算コードをコピーToolStripMenuItem, Me.HOTコードをコピーToolStripMenuItem, Me.ToolStripMenuItem1, Me.一般名で検索ToolStripMenuItem, Me.ToolStripMenuItem2, Me.添付文書を検索ToolStripMenuItem, Me.PMDAdeToolStripMenuItem, Me.ToolStripMenuItem6, Me.クリアToolStripMenuItem})
+        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.医薬品名称をコピーToolStripMenuItem, Me.一般名をコピーToolStripMenuItem, Me.薬価をコピーToolStripMenuItem, Me.YJコードをコピーToolStripMenuItem, Me.薬価基準収載医薬品コードをコピーToolStripMenuItem, Me.ToolStripSeparator4, Me.旧薬価をコピーToolStripMenuItem, Me.レセプト電算コードをコピーToolStripMenuItem, Me.HOTコードをコピーToolStripMenuItem, Me.ToolStripSeparator1, Me.一般名で検索ToolStripMenuItem, Me.ToolStripSeparator2, Me.添付文書を検索ToolStripMenuItem, Me.PMDAdeToolStripMenuItem, Me.ToolStripSeparator6, Me.クリアToolStripMenuItem})
         Me.ContextMenuStrip1.Name = "ContextMenuStrip1"
         Me.ContextMenuStrip1.Size = New System.Drawing.Size(241, 292)
         '
@@ -162,10 +162,10 @@ Partial Class BarcordPrinter
         Me.薬価基準収載医薬品コードをコピーToolStripMenuItem.Size = New System.Drawing.Size(240, 22)
         Me.薬価基準収載医薬品コードをコピーToolStripMenuItem.Text = "薬価基準収載医薬品コードをコピー"
         '
-        'ToolStripMenuItem4
+        'ToolStripSeparator4
         '
-        Me.ToolStripMenuItem4.Name = "ToolStripMenuItem4"
-        Me.ToolStripMenuItem4.Size = New System.Drawing.Size(237, 6)
+        Me.ToolStripSeparator4.Name = "ToolStripSeparator4"
+        Me.ToolStripSeparator4.Size = New System.Drawing.Size(237, 6)
         '
         '旧薬価をコピーToolStripMenuItem
         '
@@ -188,10 +188,10 @@ Partial Class BarcordPrinter
         Me.HOTコードをコピーToolStripMenuItem.Text = "HOTコードをコピー"
         Me.HOTコードをコピーToolStripMenuItem.Visible = False
         '
-        'ToolStripMenuItem1
+        'ToolStripSeparator1
         '
-        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(237, 6)
+        Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
+        Me.ToolStripSeparator1.Size = New System.Drawing.Size(237, 6)
         '
         '一般名で検索ToolStripMenuItem
         '
@@ -199,10 +199,10 @@ Partial Class BarcordPrinter
         Me.一般名で検索ToolStripMenuItem.Size = New System.Drawing.Size(240, 22)
         Me.一般名で検索ToolStripMenuItem.Text = "一般名で検索"
         '
-        'ToolStripMenuItem2
+        'ToolStripSeparator2
         '
-        Me.ToolStripMenuItem2.Name = "ToolStripMenuItem2"
-        Me.ToolStripMenuItem2.Size = New System.Drawing.Size(237, 6)
+        Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
+        Me.ToolStripSeparator2.Size = New System.Drawing.Size(237, 6)
         '
         '添付文書を検索ToolStripMenuItem
         '
@@ -216,10 +216,10 @@ Partial Class BarcordPrinter
         Me.PMDAdeToolStripMenuItem.Size = New System.Drawing.Size(240, 22)
         Me.PMDAdeToolStripMenuItem.Text = "PMDAで関連文書を表示"
         '
-        'ToolStripMenuItem6
+        'ToolStripSeparator6
         '
-        Me.ToolStripMenuItem6.Name = "ToolStripMenuItem6"
-        Me.ToolStripMenuItem6.Size = New System.Drawing.Size(237, 6)
+        Me.ToolStripSeparator6.Name = "ToolStripSeparator6"
+        Me.ToolStripSeparator6.Size = New System.Drawing.Size(237, 6)
         '
         'クリアToolStripMenuItem
         '
@@ -240,15 +240,15 @@ Partial Class BarcordPrinter
         '
         'ContextMenuStrip3
         '
-        Me.ContextMenuStrip3.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem5, Me.ToolStripSeparator3, Me.PMDAで添付文書を表示ToolStripMenuItem, Me.PMDAで関連文書を表示ToolStripMenuItem, Me.ToolStripMenuItem7, Me.ToolStripMenuItem15})
+        Me.ContextMenuStrip3.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.手動作成で編集ToolStripMenuItem, Me.ToolStripSeparator3, Me.PMDAで添付文書を表示ToolStripMenuItem, Me.PMDAで関連文書を表示ToolStripMenuItem, Me.ToolStripSeparator7, Me.クリアToolStripMenuItem2})
         Me.ContextMenuStrip3.Name = "ContextMenuStrip1"
         Me.ContextMenuStrip3.Size = New System.Drawing.Size(200, 104)
         '
-        'ToolStripMenuItem5
+        '手動作成で編集ToolStripMenuItem
         '
-        Me.ToolStripMenuItem5.Name = "ToolStripMenuItem5"
-        Me.ToolStripMenuItem5.Size = New System.Drawing.Size(199, 22)
-        Me.ToolStripMenuItem5.Text = "手動作成で編集"
+        Me.手動作成で編集ToolStripMenuItem.Name = "手動作成で編集ToolStripMenuItem"
+        Me.手動作成で編集ToolStripMenuItem.Size = New System.Drawing.Size(199, 22)
+        Me.手動作成で編集ToolStripMenuItem.Text = "手動作成で編集"
         '
         'ToolStripSeparator3
         '
@@ -267,16 +267,16 @@ Partial Class BarcordPrinter
         Me.PMDAで関連文書を表示ToolStripMenuItem.Size = New System.Drawing.Size(199, 22)
         Me.PMDAで関連文書を表示ToolStripMenuItem.Text = "PMDAで関連文書を表示"
         '
-        'ToolStripMenuItem7
+        'ToolStripSeparator7
         '
-        Me.ToolStripMenuItem7.Name = "ToolStripMenuItem7"
-        Me.ToolStripMenuItem7.Size = New System.Drawing.Size(196, 6)
+        Me.ToolStripSeparator7.Name = "ToolStripSeparator7"
+        Me.ToolStripSeparator7.Size = New System.Drawing.Size(196, 6)
         '
-        'ToolStripMenuItem15
+        'クリアToolStripMenuItem2
         '
-        Me.ToolStripMenuItem15.Name = "ToolStripMenuItem15"
-        Me.ToolStripMenuItem15.Size = New System.Drawing.Size(199, 22)
-        Me.ToolStripMenuItem15.Text = "クリア"
+        Me.クリアToolStripMenuItem2.Name = "クリアToolStripMenuItem2"
+        Me.クリアToolStripMenuItem2.Size = New System.Drawing.Size(199, 22)
+        Me.クリアToolStripMenuItem2.Text = "クリア"
         '
         'SerchText
         '
@@ -369,7 +369,7 @@ Partial Class BarcordPrinter
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FairuToolStripMenuItem, Me.編集EToolStripMenuItem, Me.ToolStripMenuItem3, Me.バージョン情報VToolStripMenuItem})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FairuToolStripMenuItem, Me.編集EToolStripMenuItem, Me.表示VToolStripMenuItem, Me.バージョン情報VToolStripMenuItem})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(810, 24)
@@ -421,12 +421,12 @@ Partial Class BarcordPrinter
         Me.発注先編集HToolStripMenuItem.Size = New System.Drawing.Size(151, 22)
         Me.発注先編集HToolStripMenuItem.Text = "発注先編集(&H)"
         '
-        'ToolStripMenuItem3
+        '表示VToolStripMenuItem
         '
-        Me.ToolStripMenuItem3.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.GTIN14表示ToolStripMenuItem, Me.JANコードに変更ToolStripMenuItem, Me.旧薬価をチップメニューに表示ToolStripMenuItem, Me.レセプト電算コードをツールチップに表示ToolStripMenuItem})
-        Me.ToolStripMenuItem3.Name = "ToolStripMenuItem3"
-        Me.ToolStripMenuItem3.Size = New System.Drawing.Size(58, 20)
-        Me.ToolStripMenuItem3.Text = "表示(&V)"
+        Me.表示VToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.GTIN14表示ToolStripMenuItem, Me.JANコードに変更ToolStripMenuItem, Me.旧薬価をチップメニューに表示ToolStripMenuItem, Me.レセプト電算コードをツールチップに表示ToolStripMenuItem})
+        Me.表示VToolStripMenuItem.Name = "表示VToolStripMenuItem"
+        Me.表示VToolStripMenuItem.Size = New System.Drawing.Size(58, 20)
+        Me.表示VToolStripMenuItem.Text = "表示(&V)"
         '
         'GTIN14表示ToolStripMenuItem
         '

@@ -87,11 +87,11 @@ Partial Public Class BarcordPrinter
     End Function
 
     Private Shared Async Function TryResolvePmdaPackageInsertByGs1Async(gs1Code As String) As Task(Of String)
-        Dim yjCode As String = NormalizePmdaText(gs1Code)
-        If yjCode = "" Then Return ""
+        Dim normalizedGs1Code As String = NormalizePmdaText(gs1Code)
+        If normalizedGs1Code = "" Then Return ""
 
         Dim initialResponse As PmdaWebResponse = Await DownloadPmdaWebResponseAsync(
-            "https://www.pmda.go.jp/PmdaSearch/bookSearch/01/" & Uri.EscapeDataString(yjCode))
+            "https://www.pmda.go.jp/PmdaSearch/bookSearch/01/" & Uri.EscapeDataString(normalizedGs1Code))
         If initialResponse Is Nothing Then Return ""
 
         Dim finalUrl As String = NormalizePmdaText(initialResponse.FinalUrl)

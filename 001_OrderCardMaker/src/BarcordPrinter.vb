@@ -97,7 +97,7 @@ Partial Public Class BarcordPrinter
     Friend WithEvents ListBox8 As System.Windows.Forms.ListBox
     Friend WithEvents ListBox9 As System.Windows.Forms.ListBox
     Friend WithEvents 発注先編集HToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents 表示VToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents GTIN14表示ToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents JANコードに変更ToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents 旧薬価をチップメニューに表示ToolStripMenuItem As ToolStripMenuItem
@@ -108,22 +108,22 @@ Partial Public Class BarcordPrinter
     Friend WithEvents ListBox12 As ListBox
     Friend WithEvents ListBox13 As ListBox
     Friend WithEvents ToolTip2 As ToolTip
-    Friend WithEvents ToolStripMenuItem4 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator4 As ToolStripSeparator
     Friend WithEvents 旧薬価をコピーToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents レセプト電算コードをコピーToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents HOTコードをコピーToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents ContextMenuStrip3 As ContextMenuStrip
-    Friend WithEvents ToolStripMenuItem5 As ToolStripMenuItem
+    Friend WithEvents 手動作成で編集ToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
-    Friend WithEvents ToolStripMenuItem15 As ToolStripMenuItem
+    Friend WithEvents クリアToolStripMenuItem2 As ToolStripMenuItem
     Friend WithEvents ListBox14 As ListBox
     Friend WithEvents ListBox15 As ListBox
     Friend WithEvents 添付文書を検索ToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem6 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
     Friend WithEvents PMDAdeToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents PMDAで添付文書を表示ToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents PMDAで関連文書を表示ToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem7 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator7 As ToolStripSeparator
     Friend WithEvents 更新を確認ToolStripMenuItem As ToolStripMenuItem
 
     ' IMM32 API - 日本語入力システム

@@ -84,7 +84,7 @@ Public Class FormTests
             f.lstRecord.SelectedIndex = 0
             f.kikaku.SelectedIndex = 0
             Dim unit As String = Nothing, seller As String = Nothing
-            WithAnswers(Sub() f.ToolStripMenuItem5.PerformClick(),
+            WithAnswers(Sub() f.手動作成で編集ToolStripMenuItem.PerformClick(),
                         Sub(d)
                             unit = Global.OrderCardMaker.My.MyProject.Forms.Form3.TextBox5.Text
                             seller = Global.OrderCardMaker.My.MyProject.Forms.Form3.TextBox6.Text

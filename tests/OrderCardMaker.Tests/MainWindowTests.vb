@@ -187,7 +187,7 @@ Public Class MainWindowTests
     Public Sub ClearEmptiesEverythingFromEachMenu()
         Dim f = Start()
         Try
-            For Each item In {f.クリアCToolStripMenuItem1, f.クリアToolStripMenuItem, f.ToolStripMenuItem15}
+            For Each item In {f.クリアCToolStripMenuItem1, f.クリアToolStripMenuItem, f.クリアToolStripMenuItem2}
                 Choose(f, "ロキソ")
                 f.CheckBox1.Checked = True
                 f.CheckBox3.Checked = False
