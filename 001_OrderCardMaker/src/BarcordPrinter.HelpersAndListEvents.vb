@@ -502,14 +502,9 @@ Partial Public Class BarcordPrinter
 
         ApplyKikakuToUi(hit)
 
-        Dim showcode As String = hit.YakkaText
+        yakka.Text = hit.YakkaText
 
-
-        yakka.Text = showcode
-
-
-        Dim data As String = hit.YjCode
-        KCode = data
+        KCode = hit.YjCode
 
         Dim dtSet As System.Data.DataSet = Nothing
         If Not TryLoadEnv(dtSet) Then

@@ -336,11 +336,9 @@ Partial Public Class BarcordPrinter
 
         ' Names shorter than 16 characters print at 16 pt, longer ones at 12 pt.
         If Form2.Yakuname.Text.Length < 16 Then
-            Dim myFontSize As Single = 16
-            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, myFontSize, FontStyle.Bold)
+            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, 16, FontStyle.Bold)
         Else
-            Dim myFontSize As Single = 12
-            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, myFontSize, FontStyle.Bold)
+            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, 12, FontStyle.Bold)
         End If
 
         Form2.TSeizou.Text = selected.Seizou

@@ -45,11 +45,9 @@ Public Class Form3
 
         ' Names shorter than 16 characters get 16pt bold, longer ones 12pt.
         If Form2.Yakuname.Text.Length < 16 Then
-            Dim fontSize As Single = 16
-            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, fontSize, FontStyle.Bold)
+            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, 16, FontStyle.Bold)
         Else
-            Dim fontSize As Single = 12
-            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, fontSize, FontStyle.Bold)
+            Form2.Yakuname.Font = New Font(Form2.Yakuname.Font.FontFamily.Name, 12, FontStyle.Bold)
         End If
 
         Form2.TSeizou.Text = TextBox6.Text
