@@ -15,7 +15,7 @@ Public Class Form5
             .CheckFileExists = True,
             .CheckPathExists = True
         }
-        If (ofd.ShowDialog() = DialogResult.OK) Then
+        If ofd.ShowDialog() = DialogResult.OK Then
             ' This relative path resolves against the current working directory, which can differ
             ' from StartupPath used for the Env folder.
             Dim strDatabase As String = "./y.mdb"

@@ -69,7 +69,7 @@ Public Module Module1
 
             Dim serializer As New XmlSerializer(GetType(EnvData))
 
-            serializer.Serialize(sw, (EnvDt))
+            serializer.Serialize(sw, EnvDt)
 
         Catch ex As Exception
 
