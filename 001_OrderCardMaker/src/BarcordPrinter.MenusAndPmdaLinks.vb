@@ -396,7 +396,7 @@ Partial Public Class BarcordPrinter
         SaveBarcodeDisplayMode()
     End Sub
 
-    Private Sub ToolStripMenuItem5_Click(sender As Object, e As EventArgs) Handles 手動作成で編集ToolStripMenuItem.Click
+    Private Sub 手動作成で編集ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 手動作成で編集ToolStripMenuItem.Click
         Dim idx As Integer = lstRecord.SelectedIndex
         If idx < 0 OrElse idx >= _hits.Count Then Exit Sub
         Dim hit As DrugHit = _hits(idx)
@@ -417,7 +417,7 @@ Partial Public Class BarcordPrinter
         Form3.ShowDialog()
     End Sub
 
-    Private Sub ToolStripMenuItem15_Click(sender As Object, e As EventArgs) Handles クリアToolStripMenuItem2.Click
+    Private Sub クリアToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles クリアToolStripMenuItem2.Click
         ContentClear()
     End Sub
 

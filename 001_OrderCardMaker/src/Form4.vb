@@ -198,7 +198,6 @@ Public Class Form4
 
             Dim objAdapter As New System.Data.OleDb.OleDbDataAdapter(objCommand)
 
-            Dim objDataSet As New DataSet()
 
 
             objAdapter.UpdateCommand = objCommand
